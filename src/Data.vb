@@ -264,3 +264,424 @@ Public Class Caisse
 		entity.Caisse = Nothing
 	End Sub
 End Class
+
+''' <summary>
+''' One ticket of a register session in dbo.Ticket; its lines and payments are linked through idTicket.
+''' </summary>
+<TableAttribute(Name:="dbo.Ticket")>  _
+Public Class Ticket
+    Implements System.ComponentModel.INotifyPropertyChanging, System.ComponentModel.INotifyPropertyChanged
+	
+	Private Shared emptyChangingEventArgs As PropertyChangingEventArgs = New PropertyChangingEventArgs(String.Empty)
+	
+	Private _id As Integer
+	
+	Private _idCaisse As Integer
+	
+	Private _heure As Date
+	
+	Private _Caisse As EntityRef(Of Caisse)
+	
+	Public Sub New()
+		MyBase.New
+		Me._Caisse = CType(Nothing, EntityRef(Of Caisse))
+	End Sub
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_id", AutoSync:=AutoSync.OnInsert, DbType:="Int NOT NULL IDENTITY", IsPrimaryKey:=true, IsDbGenerated:=true)>  _
+	Public Property id() As Integer
+		Get
+			Return Me._id
+		End Get
+		Set
+			If ((Me._id = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._id = value
+				Me.SendPropertyChanged("id")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_idCaisse", DbType:="Int NOT NULL")>  _
+	Public Property idCaisse() As Integer
+		Get
+			Return Me._idCaisse
+		End Get
+		Set
+			If ((Me._idCaisse = value)  _
+						= false) Then
+				If Me._Caisse.HasLoadedOrAssignedValue Then
+					Throw New System.Data.Linq.ForeignKeyReferenceAlreadyHasValueException()
+				End If
+				Me.SendPropertyChanging
+				Me._idCaisse = value
+				Me.SendPropertyChanged("idCaisse")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_heure", DbType:="DateTime NOT NULL")>  _
+	Public Property heure() As Date
+		Get
+			Return Me._heure
+		End Get
+		Set
+			If ((Me._heure = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._heure = value
+				Me.SendPropertyChanged("heure")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.AssociationAttribute(Name:="Caisse_Ticket", Storage:="_Caisse", ThisKey:="idCaisse", OtherKey:="id", IsForeignKey:=true)>  _
+	Public Property Caisse() As Caisse
+		Get
+			Return Me._Caisse.Entity
+		End Get
+		Set
+			Dim previousValue As Caisse = Me._Caisse.Entity
+			If ((Object.Equals(previousValue, value) = false)  _
+						OrElse (Me._Caisse.HasLoadedOrAssignedValue = false)) Then
+				Me.SendPropertyChanging
+				If ((previousValue Is Nothing)  _
+							= false) Then
+					Me._Caisse.Entity = Nothing
+					previousValue.Tickets.Remove(Me)
+				End If
+				Me._Caisse.Entity = value
+				If ((value Is Nothing)  _
+							= false) Then
+					value.Tickets.Add(Me)
+					Me._idCaisse = value.id
+				Else
+					Me._idCaisse = CType(Nothing, Integer)
+				End If
+				Me.SendPropertyChanged("Caisse")
+			End If
+		End Set
+	End Property
+	
+	Public Event PropertyChanging As PropertyChangingEventHandler Implements System.ComponentModel.INotifyPropertyChanging.PropertyChanging
+	
+	Public Event PropertyChanged As PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+	
+	Protected Overridable Sub SendPropertyChanging()
+		If (Not (Me.PropertyChangingEvent) Is Nothing) Then
+			RaiseEvent PropertyChanging(Me, emptyChangingEventArgs)
+		End If
+	End Sub
+	
+	Protected Overridable Sub SendPropertyChanged(ByVal propertyName As String)
+		If (Not (Me.PropertyChangedEvent) Is Nothing) Then
+			RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+		End If
+	End Sub
+End Class
+
+''' <summary>
+''' One line of a ticket in dbo.TicketLigne. A line whose idArticle matches no article is a register discount.
+''' </summary>
+<TableAttribute(Name:="dbo.TicketLigne")>  _
+Public Class TicketLigne
+    Implements System.ComponentModel.INotifyPropertyChanging, System.ComponentModel.INotifyPropertyChanged
+	
+	Private Shared emptyChangingEventArgs As PropertyChangingEventArgs = New PropertyChangingEventArgs(String.Empty)
+	
+	Private _id As Integer
+	
+	Private _idTicket As Integer
+	
+	Private _idArticle As Nullable(Of Integer)
+	
+	Private _quantite As Integer
+	
+	Private _pVente As Decimal
+	
+	Private _remise As Nullable(Of Decimal)
+	
+	Private _Article As EntityRef(Of Article)
+	
+	Public Sub New()
+		MyBase.New
+		Me._Article = CType(Nothing, EntityRef(Of Article))
+	End Sub
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_id", AutoSync:=AutoSync.OnInsert, DbType:="Int NOT NULL IDENTITY", IsPrimaryKey:=true, IsDbGenerated:=true)>  _
+	Public Property id() As Integer
+		Get
+			Return Me._id
+		End Get
+		Set
+			If ((Me._id = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._id = value
+				Me.SendPropertyChanged("id")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_idTicket", DbType:="Int NOT NULL")>  _
+	Public Property idTicket() As Integer
+		Get
+			Return Me._idTicket
+		End Get
+		Set
+			If ((Me._idTicket = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._idTicket = value
+				Me.SendPropertyChanged("idTicket")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_idArticle", DbType:="Int")>  _
+	Public Property idArticle() As Nullable(Of Integer)
+		Get
+			Return Me._idArticle
+		End Get
+		Set
+			If (Me._idArticle.Equals(value) = false) Then
+				If Me._Article.HasLoadedOrAssignedValue Then
+					Throw New System.Data.Linq.ForeignKeyReferenceAlreadyHasValueException()
+				End If
+				Me.SendPropertyChanging
+				Me._idArticle = value
+				Me.SendPropertyChanged("idArticle")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_quantite", DbType:="Int NOT NULL")>  _
+	Public Property quantite() As Integer
+		Get
+			Return Me._quantite
+		End Get
+		Set
+			If ((Me._quantite = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._quantite = value
+				Me.SendPropertyChanged("quantite")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_pVente", DbType:="Decimal(19,2) NOT NULL")>  _
+	Public Property pVente() As Decimal
+		Get
+			Return Me._pVente
+		End Get
+		Set
+			If ((Me._pVente = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._pVente = value
+				Me.SendPropertyChanged("pVente")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_remise", DbType:="Decimal(19,2)")>  _
+	Public Property remise() As Nullable(Of Decimal)
+		Get
+			Return Me._remise
+		End Get
+		Set
+			If (Me._remise.Equals(value) = false) Then
+				Me.SendPropertyChanging
+				Me._remise = value
+				Me.SendPropertyChanged("remise")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.AssociationAttribute(Name:="Article_TicketLigne", Storage:="_Article", ThisKey:="idArticle", OtherKey:="id", IsForeignKey:=true)>  _
+	Public Property Article() As Article
+		Get
+			Return Me._Article.Entity
+		End Get
+		Set
+			Dim previousValue As Article = Me._Article.Entity
+			If ((Object.Equals(previousValue, value) = false)  _
+						OrElse (Me._Article.HasLoadedOrAssignedValue = false)) Then
+				Me.SendPropertyChanging
+				If ((previousValue Is Nothing)  _
+							= false) Then
+					Me._Article.Entity = Nothing
+				End If
+				Me._Article.Entity = value
+				If ((value Is Nothing)  _
+							= false) Then
+					Me._idArticle = value.id
+				Else
+					Me._idArticle = CType(Nothing, Nullable(Of Integer))
+				End If
+				Me.SendPropertyChanged("Article")
+			End If
+		End Set
+	End Property
+	
+	Public Event PropertyChanging As PropertyChangingEventHandler Implements System.ComponentModel.INotifyPropertyChanging.PropertyChanging
+	
+	Public Event PropertyChanged As PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+	
+	Protected Overridable Sub SendPropertyChanging()
+		If (Not (Me.PropertyChangingEvent) Is Nothing) Then
+			RaiseEvent PropertyChanging(Me, emptyChangingEventArgs)
+		End If
+	End Sub
+	
+	Protected Overridable Sub SendPropertyChanged(ByVal propertyName As String)
+		If (Not (Me.PropertyChangedEvent) Is Nothing) Then
+			RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+		End If
+	End Sub
+End Class
+
+''' <summary>
+''' One payment of a ticket in dbo.TicketReglement.
+''' </summary>
+<TableAttribute(Name:="dbo.TicketReglement")>  _
+Public Class TicketReglement
+    Implements System.ComponentModel.INotifyPropertyChanging, System.ComponentModel.INotifyPropertyChanged
+	
+	Private Shared emptyChangingEventArgs As PropertyChangingEventArgs = New PropertyChangingEventArgs(String.Empty)
+	
+	Private _id As Integer
+	
+	Private _idTicket As Integer
+	
+	Private _montant As Decimal
+	
+	Public Sub New()
+		MyBase.New
+	End Sub
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_id", AutoSync:=AutoSync.OnInsert, DbType:="Int NOT NULL IDENTITY", IsPrimaryKey:=true, IsDbGenerated:=true)>  _
+	Public Property id() As Integer
+		Get
+			Return Me._id
+		End Get
+		Set
+			If ((Me._id = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._id = value
+				Me.SendPropertyChanged("id")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_idTicket", DbType:="Int NOT NULL")>  _
+	Public Property idTicket() As Integer
+		Get
+			Return Me._idTicket
+		End Get
+		Set
+			If ((Me._idTicket = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._idTicket = value
+				Me.SendPropertyChanged("idTicket")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_montant", DbType:="Decimal(19,2) NOT NULL")>  _
+	Public Property montant() As Decimal
+		Get
+			Return Me._montant
+		End Get
+		Set
+			If ((Me._montant = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._montant = value
+				Me.SendPropertyChanged("montant")
+			End If
+		End Set
+	End Property
+	
+	Public Event PropertyChanging As PropertyChangingEventHandler Implements System.ComponentModel.INotifyPropertyChanging.PropertyChanging
+	
+	Public Event PropertyChanged As PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+	
+	Protected Overridable Sub SendPropertyChanging()
+		If (Not (Me.PropertyChangingEvent) Is Nothing) Then
+			RaiseEvent PropertyChanging(Me, emptyChangingEventArgs)
+		End If
+	End Sub
+	
+	Protected Overridable Sub SendPropertyChanged(ByVal propertyName As String)
+		If (Not (Me.PropertyChangedEvent) Is Nothing) Then
+			RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+		End If
+	End Sub
+End Class
+
+''' <summary>
+''' One article in dbo.Article, with its EAN bar code.
+''' </summary>
+<TableAttribute(Name:="dbo.Article")>  _
+Public Class Article
+    Implements System.ComponentModel.INotifyPropertyChanging, System.ComponentModel.INotifyPropertyChanged
+	
+	Private Shared emptyChangingEventArgs As PropertyChangingEventArgs = New PropertyChangingEventArgs(String.Empty)
+	
+	Private _id As Integer
+	
+	Private _codeB_EAN As String
+	
+	Public Sub New()
+		MyBase.New
+	End Sub
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_id", AutoSync:=AutoSync.OnInsert, DbType:="Int NOT NULL IDENTITY", IsPrimaryKey:=true, IsDbGenerated:=true)>  _
+	Public Property id() As Integer
+		Get
+			Return Me._id
+		End Get
+		Set
+			If ((Me._id = value)  _
+						= false) Then
+				Me.SendPropertyChanging
+				Me._id = value
+				Me.SendPropertyChanged("id")
+			End If
+		End Set
+	End Property
+	
+	<Global.System.Data.Linq.Mapping.ColumnAttribute(Storage:="_codeB_EAN", DbType:="VarChar(50)")>  _
+	Public Property codeB_EAN() As String
+		Get
+			Return Me._codeB_EAN
+		End Get
+		Set
+			If (String.Equals(Me._codeB_EAN, value) = false) Then
+				Me.SendPropertyChanging
+				Me._codeB_EAN = value
+				Me.SendPropertyChanged("codeB_EAN")
+			End If
+		End Set
+	End Property
+	
+	Public Event PropertyChanging As PropertyChangingEventHandler Implements System.ComponentModel.INotifyPropertyChanging.PropertyChanging
+	
+	Public Event PropertyChanged As PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+	
+	Protected Overridable Sub SendPropertyChanging()
+		If (Not (Me.PropertyChangingEvent) Is Nothing) Then
+			RaiseEvent PropertyChanging(Me, emptyChangingEventArgs)
+		End If
+	End Sub
+	
+	Protected Overridable Sub SendPropertyChanged(ByVal propertyName As String)
+		If (Not (Me.PropertyChangedEvent) Is Nothing) Then
+			RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
+		End If
+	End Sub
+End Class
