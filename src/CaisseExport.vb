@@ -9,7 +9,7 @@ Friend Class CaisseExport
 	
 	Private Shared _cxString as String
     ' Repertoire ou seront créés les fichiers pour le transfert sur le site ftp
-    Friend Const GenerationDirectory as String = "Data\"
+    Friend Shared ReadOnly GenerationDirectory as String = "Data" & Path.DirectorySeparatorChar
 
     ''' <summary>
     ''' result is only appended to, never reset. The return value is False if a register was
