@@ -41,12 +41,17 @@ Public Class SettingsDialogTests
 
     <Fact>
     Public Sub ValiderWithValidHourClosesAndSaves()
-        extSuiteLormebex.My.Settings.ExportTime = "5"
-        extSuiteLormebex.My.Settings.Save()
+        ' Starts from no saved settings, as a first start does.
+        Dim store = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
+        For Each folder In Directory.GetDirectories(store, "extSuiteLormebex.Tests_*", SearchOption.AllDirectories)
+            Directory.Delete(folder, True)
+        Next
+        extSuiteLormebex.My.Settings.Reload()
         Assert.Equal(DialogResult.OK, ClickValider("6"))
         Assert.Null(_messageCaption)
         extSuiteLormebex.My.Settings.Reload()
         Assert.Equal("6", extSuiteLormebex.My.Settings.ExportTime)
+        Assert.Equal("localhost", extSuiteLormebex.My.Settings.ServerName)
     End Sub
 
 End Class
