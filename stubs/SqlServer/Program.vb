@@ -62,7 +62,7 @@ Module Program
                             Dim reader As New BinaryReader(New MemoryStream(request))
                             reader.ReadBytes(reader.ReadInt32() - 4) ' ALL_HEADERS
                             If type = &H1 Then
-                                Execute(Encoding.Unicode.GetString(reader.ReadBytes(request.Length - 4)), Nothing, reply)
+                                Execute(Encoding.Unicode.GetString(reader.ReadBytes(request.Length - CInt(reader.BaseStream.Position))), Nothing, reply)
                             Else
                                 Rpc(reader, reply)
                             End If
