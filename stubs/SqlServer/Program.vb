@@ -156,13 +156,18 @@ Module Program
         Dim statement As String = Nothing
         Dim parameters As New Dictionary(Of String, Object)
         Dim index = 0
-        While r.BaseStream.Position < r.BaseStream.Length
-            Dim name = Encoding.Unicode.GetString(r.ReadBytes(2 * r.ReadByte()))
-            r.ReadByte() ' status
-            Dim value = ReadValue(r)
-            If index = 0 Then statement = CStr(value) Else If index > 1 Then parameters(name) = value
-            index += 1
-        End While
+        Try
+            While r.BaseStream.Position < r.BaseStream.Length
+                Dim name = Encoding.Unicode.GetString(r.ReadBytes(2 * r.ReadByte()))
+                r.ReadByte() ' status
+                Dim value = ReadValue(r)
+                If index = 0 Then statement = CStr(value) Else If index > 1 Then parameters(name) = value
+                index += 1
+            End While
+        Catch ex As NotSupportedException
+            WriteError(w, ex.Message)
+            Return
+        End Try
         Execute(statement, parameters, w)
     End Sub
 
@@ -238,11 +243,7 @@ Module Program
                 End Using
             Catch ex As Exception
                 Console.WriteLine(ex)
-                Dim message = Encoding.Unicode.GetBytes(ex.Message)
-                w.Write(CByte(&HAA)) : w.Write(CUShort(4 + 1 + 1 + 2 + message.Length + 1 + 1 + 4))
-                w.Write(50000) : w.Write(CByte(1)) : w.Write(CByte(16))
-                w.Write(CUShort(message.Length \ 2)) : w.Write(message) : w.Write(CByte(0)) : w.Write(CByte(0)) : w.Write(1)
-                WriteDone(w, &H2, 0)
+                WriteError(w, ex.Message)
             End Try
         End SyncLock
     End Sub
@@ -310,6 +311,15 @@ Module Program
             Return If(TryCast(cmd.ExecuteScalar(), String), typeName)
         End Using
     End Function
+
+    ''' <summary>ERROR (number 50000, class 16) and a DONE with its error bit.</summary>
+    Private Sub WriteError(ByVal w As BinaryWriter, ByVal text As String)
+        Dim message = Encoding.Unicode.GetBytes(text)
+        w.Write(CByte(&HAA)) : w.Write(CUShort(4 + 1 + 1 + 2 + message.Length + 1 + 1 + 4))
+        w.Write(50000) : w.Write(CByte(1)) : w.Write(CByte(16))
+        w.Write(CUShort(message.Length \ 2)) : w.Write(message) : w.Write(CByte(0)) : w.Write(CByte(0)) : w.Write(1)
+        WriteDone(w, &H2, 0)
+    End Sub
 
     Private Sub WriteDone(ByVal w As BinaryWriter, ByVal status As Integer, ByVal count As Long)
         w.Write(CByte(&HFD)) : w.Write(CUShort(status)) : w.Write(CUShort(&HC1)) : w.Write(count)
