@@ -148,8 +148,8 @@ Friend Class CaisseExport
                                     ' The line discount is added back to get the price before
                                     ' discount. For example, pVente 18.00, remise 2.00 and
                                     ' quantite 2 give 10.00.
-                                    pObject = Math.Round(Math.Abs(ln.pVente + ln.remise.Value) / ln.quantite, 2, MidpointRounding.AwayFromZero) ' colonne AN
-                                    remise = Math.Abs(ln.remise.Value) ' colonne AP
+                                    pObject = Math.Round(Math.Abs(ln.pVente + ln.remise.GetValueOrDefault) / ln.quantite, 2, MidpointRounding.AwayFromZero) ' colonne AN
+                                    remise = Math.Abs(ln.remise.GetValueOrDefault) ' colonne AP
                                 End If
 
                                 Try

@@ -150,7 +150,7 @@ Public Class Caisse
 						= false) Then
 				Me.SendPropertyChanging
 				Me._date = value
-				Me.SendPropertyChanged("[date]")
+				Me.SendPropertyChanged("date")
 			End If
 		End Set
 	End Property

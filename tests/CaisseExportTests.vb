@@ -32,6 +32,7 @@ Public Class CaisseExportTests
             "TV;F001;000000010;FRFR;LM;ES;EUR;1;1;0;;;45.00;True",
             "TV;F001;000000011;FRFR;ET;02/03/2026;001;;EUR;1934;1;0;VE;FR;T001G;;PVFR;;32400;000000011",
             "TV;F001;000000011;FRFR;LT;1;;012345678901;;-1;12.00;0.00;;;20.00;;12.00;",
+            "TV;F001;000000011;FRFR;LT;2;;12345678;;1;3.50;0;;;20.00;;3.50;",
             "TV;F001;000000011;FRFR;LM;ES;EUR;1;1;0;;;-12.00;True"}, lines.Skip(1).ToArray())
     End Sub
 

@@ -3,7 +3,7 @@ INSERT INTO dbo.Article VALUES (1, '3012345678901'), (2, '12345678'), (3, NULL);
 -- 2026-03-02: register 1 (code 001), two tickets
 INSERT INTO dbo.Caisse VALUES (1, 1, '2026-03-02 00:00:00', 150.00, 1, '2026-03-02 19:00:00', NULL);
 INSERT INTO dbo.Ticket VALUES (10, 1, '2026-03-02 14:30:05'), (11, 1, '2026-03-02 09:00:00');
-INSERT INTO dbo.TicketLigne VALUES (100, 10, 1, 2, 18.00, 2.00), (101, 10, NULL, 1, -5.00, NULL), (102, 10, 2, 1, 3.50, -3.50), (110, 11, 1, 1, -12.00, 0.00);
+INSERT INTO dbo.TicketLigne VALUES (100, 10, 1, 2, 18.00, 2.00), (101, 10, NULL, 1, -5.00, NULL), (102, 10, 2, 1, 3.50, -3.50), (110, 11, 1, 1, -12.00, 0.00), (111, 11, 2, 1, 3.50, NULL);
 INSERT INTO dbo.TicketReglement VALUES (100, 10, 30.00), (101, 10, 20.00), (110, 11, -12.00);
 -- 2026-03-03: a register missing from Caisses.txt
 INSERT INTO dbo.Caisse VALUES (2, 99, '2026-03-03 00:00:00', 0, 0, NULL, NULL);
