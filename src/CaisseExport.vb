@@ -16,7 +16,6 @@ Friend Class CaisseExport
     ''' skipped, an upload failed or an error occurred.
     ''' </summary>
     Public Shared Function Generate(ByVal theDate As Date, ByRef result As String) As Boolean
-        Dim retVal As Boolean
         Dim sb As New Text.StringBuilder
         Dim res As Boolean = True
 
@@ -167,8 +166,7 @@ Friend Class CaisseExport
                                     result &= String.Format("Erreur de génération: {0}", ex.ToString) & vbNewLine
                                     result &= String.Format("Ticket  {0}" & vbNewLine, tick.id)
                                     result &= String.Format("Ligne  {0}" & vbNewLine, ln.id)
-                                    retVal = False
-                                    Return retVal
+                                    Return False
                                 End Try
 
                                 sepTV.Clean()
@@ -253,8 +251,7 @@ Friend Class CaisseExport
             result &= String.Format("Erreur de génération: {0}", ex.ToString) & vbNewLine
             res = False
         End try
-        retVal = res
-        Return retVal
+        Return res
     End Function
 
     ''' <summary>
