@@ -20,7 +20,7 @@ Friend Class CaisseExport
         Dim res As Boolean = True
 
         Dim filename As String = ""
-        Dim pObject As Nullable(Of Decimal)
+        Dim prixArticle As Nullable(Of Decimal)
         Dim remise As Decimal
         Dim codebarre As String
 
@@ -141,13 +141,13 @@ Friend Class CaisseExport
                                     ' Unit price rounded to 2 places, with midpoints rounded away
                                     ' from zero. A quantite of zero throws and ends the run in the
                                     ' outer Catch.
-                                    pObject = Math.Round(Math.Abs(ln.pVente) / ln.quantite, 2, MidpointRounding.AwayFromZero) ' colonne AN
+                                    prixArticle = Math.Round(Math.Abs(ln.pVente) / ln.quantite, 2, MidpointRounding.AwayFromZero) ' colonne AN
                                     remise = 0
                                 Else
                                     ' The line discount is added back to get the price before
                                     ' discount. For example, pVente 18.00, remise 2.00 and
                                     ' quantite 2 give 10.00.
-                                    pObject = Math.Round(Math.Abs(ln.pVente + ln.remise.GetValueOrDefault) / ln.quantite, 2, MidpointRounding.AwayFromZero) ' colonne AN
+                                    prixArticle = Math.Round(Math.Abs(ln.pVente + ln.remise.GetValueOrDefault) / ln.quantite, 2, MidpointRounding.AwayFromZero) ' colonne AN
                                     remise = Math.Abs(ln.remise.GetValueOrDefault) ' colonne AP
                                 End If
 
@@ -184,13 +184,13 @@ Friend Class CaisseExport
                                 sepTV.AddElementFormat("{0}", ln.quantite * Math.Sign(ln.pVente))
                                 ' ToString follows the current culture, so a decimal comma is
                                 ' replaced with a point.
-                                sepTV.AddElement(pObject.ToString.Replace(",", ".")) ' Prix article TTC
+                                sepTV.AddElement(prixArticle.ToString.Replace(",", ".")) ' Prix article TTC
                                 sepTV.AddElement(remise.ToString.Replace(",", ".")) ' Remise à la ligne (système EPS)
                                 sepTV.AddElement("")
                                 sepTV.AddElement("")
                                 sepTV.AddElement("20.00")
                                 sepTV.AddElement("")
-                                sepTV.AddElement(pObject.ToString.Replace(",", ".")) ' Prix du magasin avant remise (remise à la ligne pas vue par la comptable)
+                                sepTV.AddElement(prixArticle.ToString.Replace(",", ".")) ' Prix du magasin avant remise (remise à la ligne pas vue par la comptable)
                                 sepTV.AddElement("")
 
                                 sb.AppendLine(sepTV.Build)
